@@ -1388,6 +1388,71 @@ Public Class Hintergrund
     End Function
 
     ''' <summary>
+    ''' Puts the newest channel 1 reading into wert.LinieK1(0).Y and counts it in Punktzähler. In ML2
+    ''' mode the reading is the text of wert.MesswertK1_ML2 in the unit wert.EinheitK1; "Over" or no
+    ''' number leaves the point where it was.
+    ''' </summary>
+    Private Sub Punkte_K1_berechnen(ByRef Punktzähler As Integer)
+        Dim volt As Double = wert.MesswertK1
+        If IsML2 Then
+            If Not Double.TryParse(wert.MesswertK1_ML2, volt) Then Exit Sub
+            volt *= Einheit_in_Volt(wert.EinheitK1)
+        End If
+        wert.LinieK1(0).Y = Punkt_Y(volt, RangeK1.Value, faktork1, position.Versatz_Skala1)
+        Punktzähler += 1
+    End Sub
+
+    Private Sub Punkte_K2_berechnen(ByRef Punktzähler As Integer)
+        Dim volt As Double = wert.MesswertK2
+        If IsML2 Then
+            If Not Double.TryParse(wert.MesswertK2_ML2, volt) Then Exit Sub
+            volt *= Einheit_in_Volt(wert.EinheitK2)
+        End If
+        wert.LinieK2(0).Y = Punkt_Y(volt, RangeK2.Value, faktork2, position.Versatz_Skala2)
+    End Sub
+
+    Private Function Einheit_in_Volt(Einheit As String) As Double
+        Select Case Einheit
+            Case "µV"
+                Return 0.000001
+            Case "mV"
+                Return 0.001
+        End Select
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Height of a reading on the scale: steps 0 and 1 of the range count in µV, 2 to 4 in mV and 5
+    ''' and 6 in V, as the labels do. The centre label stands at 50 + 3 * Messbereich px and each
+    ''' tick, 1.5 * Messbereich px lower, is faktor / 2 less; Versatz moves the curve with the
+    ''' offset.
+    ''' </summary>
+    Private Function Punkt_Y(volt As Double, stufe As Integer, faktor As Double, Versatz As Integer) As Single
+        Dim Messbereich As Integer = Math.Abs(CInt(position(position.Y1, Me.Height)))
+        Select Case stufe
+            Case 0, 1
+                volt *= 1000000
+            Case 2 To 4
+                volt *= 1000
+        End Select
+        Return 50 + 3 * Messbereich - volt * 3 * Messbereich / faktor + Versatz
+    End Function
+
+    ''' <summary>
+    ''' Battery symbol in the readout, filled in proportion to wert.Batterie (0 to 100), with the
+    ''' percentage beside it. Zeichnen clips it to x 665 to 795, y 348 to 408.
+    ''' </summary>
+    Private Sub Batterie_zeichnen()
+        Dim Rahmen As New Rectangle(position.AnzeigeX1 + 10, 364, 60, 24)
+        With zeichenfläche
+            .DrawRectangle(Pens.White, Rahmen)
+            .FillRectangle(Brushes.White, Rahmen.Right + 1, Rahmen.Top + 7, 4, 10)
+            .FillRectangle(New SolidBrush(Color.FromArgb(147, 183, 156)), Rahmen.Left + 2, Rahmen.Top + 2, CInt((Rahmen.Width - 3) * wert.Batterie / 100), Rahmen.Height - 3)
+            .DrawString(wert.Batterie & " %", New Font("Arial", 16, FontStyle.Bold, GraphicsUnit.Pixel), ScalaBrush, Rahmen.Right + 8, Rahmen.Top + 3)
+        End With
+    End Sub
+
+    ''' <summary>
     ''' Draws one frame into bmp; nothing is drawn while aufruf is below 1. aufruf_zeichnen runs 1
     ''' to 9 and then 0. The holes move 2 px per step, so their shift runs 0 to 18 px before
     ''' snapping back.

@@ -163,6 +163,25 @@ Public Class Werte
         End Set
 
     End Property
+    ''' <summary>
+    ''' The holes along the top of the paper, 20 px apart, so that Löcher_schieben's 0 to 18 px
+    ''' shift snaps back without a jump.
+    ''' </summary>
+    Public Sub Löcher_Initialisieren()
+        For i As Integer = 0 To 28
+            Loch(i) = New Point(5 + 20 * i, 4)
+        Next
+    End Sub
+    ''' <summary>
+    ''' Both curves flat at half the height, index 0 (the newest point) at x and every older one
+    ''' 2 px further left.
+    ''' </summary>
+    Public Sub Linien_initialisieren_K1_K2(x As Integer, höhe As Integer)
+        For i As Integer = 0 To anz_punkte
+            LinieK1(i) = New PointF(x - 2 * i, höhe / 2)
+            LinieK2(i) = New PointF(x - 2 * i, höhe / 2)
+        Next
+    End Sub
     Public Sub Lösch_Linien_kopieren()
         ' Arrays are reference types, so this shares the arrays instead of copying them. Later
         ' changes to LinieK1 and LinieK2 show up in the lösch arrays too.
