@@ -216,10 +216,10 @@ Public Class Hintergrund
         End With
         wert.Löcher_Initialisieren()
         Call wert.Linien_initialisieren_K1_K2(position.Plottbreite - 21, Height)
-        ' Assigning a different value makes RangeK1_ValueChanged run again now that the form is
-        ' set up.
-        RangeK1.Value = Personalisierung.Bereich1 + 1
-        RangeK2.Value = Personalisierung.Bereich2 + 1
+        ' Runs the range handlers again now that the form is set up; the saved range may equal
+        ' the designer's value, which raises no ValueChanged.
+        RangeK1_ValueChanged(RangeK1, EventArgs.Empty)
+        RangeK2_ValueChanged(RangeK2, EventArgs.Empty)
         Timer1.Enabled = True
         Call Daten_aufbereiten()
 
