@@ -2102,7 +2102,7 @@ Public Class Hintergrund
 
             'werte vor dem Ausdrucken bearbeiten; die range-Werte entstammen minilog-Firm
             If DS.MessbereichK1 = " 300mV" Then
-                If wert.MesswertK1 > range1_max Then
+                If wert.MesswertK1 * 1000 > range1_max Then
                     Sollwert_K1 = "over  "
                 Else
                     Sollwert_K1 = Format(wert.MesswertK1 * 1000, "##0.0")
@@ -2167,7 +2167,7 @@ Public Class Hintergrund
             .DrawString(wert.EinheitK2, MessbereichFont, FührungBrush, position.AnzeigeX1 + position.AnzeigeBreite - 25, position.Y1 + 100 + 55 + 1 + 25)
 
             If DS.MessbereichK2 = " 300mV" Then
-                If wert.MesswertK2 > range1_max Then
+                If wert.MesswertK2 * 1000 > range1_max Then
                     Sollwert_K2 = "over  "
                 Else
                     Sollwert_K2 = Format(wert.MesswertK2 * 1000, "##0.0")
