@@ -2053,19 +2053,19 @@ Public Class Hintergrund
             Dim Temp As Double
             If Range = 0 Then
                 Temp = dWert * 1000000
-                Temp = Math.Round(Temp) \ 10 * 10
+                Temp = (Math.Round(Temp) \ 10) * 10
                 Temp /= 1000
                 Result = Format(Temp, "##0.0") & " " & "m" & strEinheit
             End If
             If Range = 1 Then
                 Temp = dWert * 10000
-                Temp = Math.Round(Temp) \ 10 * 10
+                Temp = (Math.Round(Temp) \ 10) * 10
                 Temp /= 10000
                 Result = Format(Temp, "##0.00") & " " & strEinheit
             End If
             If Range = 2 Then
                 Temp = dWert * 10000
-                Temp = Math.Round(Temp) \ 10 * 10
+                Temp = (Math.Round(Temp) \ 10) * 10
                 Temp /= 10000
                 Result = Format(Temp, "##0.0") & " " & strEinheit
             End If
