@@ -16,16 +16,20 @@ Public Module Starter
 
     <STAThread()>
     Sub Main(args As String())
-        Patchen()
+        Lücken_schließen()
+        Dim h As New Harmony("serial-launcher-events")
+        h.Patch(AccessTools.Method(GetType(SerialPort), "Open"), postfix:=New HarmonyMethod(GetType(Starter), NameOf(Nach_Open)))
         Dim Programm As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LogPlot20.exe"))
         Programm.EntryPoint.Invoke(Nothing, New Object() {args})
     End Sub
 
-    Public Sub Patchen()
+    ''' <summary>
+    ''' Gaps (1) and (2); the tests, which raise DataReceived themselves, take only these.
+    ''' </summary>
+    Public Sub Lücken_schließen()
         Dim h As New Harmony("serial-launcher")
         h.Patch(AccessTools.PropertySetter(GetType(SerialPort), "ReceivedBytesThreshold"), New HarmonyMethod(GetType(Starter), NameOf(Schwelle_setzen)))
         h.Patch(AccessTools.Method("System.IO.Ports.SerialPortStream:SetSignal"), New HarmonyMethod(GetType(Starter), NameOf(Überspringen)))
-        h.Patch(AccessTools.Method(GetType(SerialPort), "Open"), postfix:=New HarmonyMethod(GetType(Starter), NameOf(Nach_Open)))
     End Sub
 
     Private Function Schwelle_setzen(__instance As SerialPort, value As Integer) As Boolean
