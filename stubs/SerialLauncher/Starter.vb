@@ -17,6 +17,7 @@ Public Module Starter
     <STAThread()>
     Sub Main(args As String())
         Lücken_schließen()
+        ToolTipAutoPop.Lücke_schließen()
         Dim h As New Harmony("serial-launcher-events")
         h.Patch(AccessTools.Method(GetType(SerialPort), "Open"), postfix:=New HarmonyMethod(GetType(Starter), NameOf(Nach_Open)))
         Dim Programm As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LogPlot20.exe"))
