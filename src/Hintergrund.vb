@@ -1388,28 +1388,38 @@ Public Class Hintergrund
     End Function
 
     ''' <summary>
-    ''' Puts the newest channel 1 reading into wert.LinieK1(0).Y and counts it in Punktzähler. In ML2
-    ''' mode the reading is the text of wert.MesswertK1_ML2 in the unit wert.EinheitK1; "Over" or no
-    ''' number leaves the point where it was.
+    ''' Puts the newest channel 1 reading into wert.LinieK1(0).Y and counts it in Punktzähler.
     ''' </summary>
     Private Sub Punkte_K1_berechnen(ByRef Punktzähler As Integer)
-        Dim volt As Double = wert.MesswertK1
-        If IsML2 Then
-            If Not Double.TryParse(wert.MesswertK1_ML2, volt) Then Exit Sub
-            volt *= Einheit_in_Volt(wert.EinheitK1)
-        End If
-        wert.LinieK1(0).Y = Punkt_Y(volt, RangeK1.Value, faktork1, position.Versatz_Skala1)
-        Punktzähler += 1
+        If Punkt_setzen(wert.LinieK1, wert.MesswertK1, wert.MesswertK1_ML2, wert.EinheitK1, RangeK1.Value, faktork1, position.Versatz_Skala1) Then Punktzähler += 1
     End Sub
 
     Private Sub Punkte_K2_berechnen(ByRef Punktzähler As Integer)
-        Dim volt As Double = wert.MesswertK2
-        If IsML2 Then
-            If Not Double.TryParse(wert.MesswertK2_ML2, volt) Then Exit Sub
-            volt *= Einheit_in_Volt(wert.EinheitK2)
-        End If
-        wert.LinieK2(0).Y = Punkt_Y(volt, RangeK2.Value, faktork2, position.Versatz_Skala2)
+        Punkt_setzen(wert.LinieK2, wert.MesswertK2, wert.MesswertK2_ML2, wert.EinheitK2, RangeK2.Value, faktork2, position.Versatz_Skala2)
     End Sub
+
+    ''' <summary>
+    ''' Sets the newest point of a curve from the reading in volts, or in ML2 mode from the text of
+    ''' the reading in its unit; "Over" or no number leaves the point where it was and gives False.
+    ''' Steps 0 and 1 of the range count in µV, 2 to 4 in mV and 5 and 6 in V, as the labels do. The
+    ''' centre label stands at 50 + 3 * Messbereich px and each tick, 1.5 * Messbereich px lower, is
+    ''' faktor / 2 less; Versatz moves the curve with the offset.
+    ''' </summary>
+    Private Function Punkt_setzen(Linie() As PointF, volt As Double, Text_ML2 As String, Einheit As String, stufe As Integer, faktor As Double, Versatz As Integer) As Boolean
+        If IsML2 Then
+            If Not Double.TryParse(Text_ML2, volt) Then Return False
+            volt *= Einheit_in_Volt(Einheit)
+        End If
+        Select Case stufe
+            Case 0, 1
+                volt *= 1000000
+            Case 2 To 4
+                volt *= 1000
+        End Select
+        Dim Messbereich As Integer = Math.Abs(CInt(position(position.Y1, Me.Height)))
+        Linie(0).Y = 50 + 3 * Messbereich - volt * 3 * Messbereich / faktor + Versatz
+        Return True
+    End Function
 
     Private Function Einheit_in_Volt(Einheit As String) As Double
         Select Case Einheit
@@ -1419,23 +1429,6 @@ Public Class Hintergrund
                 Return 0.001
         End Select
         Return 1
-    End Function
-
-    ''' <summary>
-    ''' Height of a reading on the scale: steps 0 and 1 of the range count in µV, 2 to 4 in mV and 5
-    ''' and 6 in V, as the labels do. The centre label stands at 50 + 3 * Messbereich px and each
-    ''' tick, 1.5 * Messbereich px lower, is faktor / 2 less; Versatz moves the curve with the
-    ''' offset.
-    ''' </summary>
-    Private Function Punkt_Y(volt As Double, stufe As Integer, faktor As Double, Versatz As Integer) As Single
-        Dim Messbereich As Integer = Math.Abs(CInt(position(position.Y1, Me.Height)))
-        Select Case stufe
-            Case 0, 1
-                volt *= 1000000
-            Case 2 To 4
-                volt *= 1000
-        End Select
-        Return 50 + 3 * Messbereich - volt * 3 * Messbereich / faktor + Versatz
     End Function
 
     ''' <summary>
