@@ -453,7 +453,8 @@ Public Class Hintergrund
     End Function
 
     ''' <summary>
-    ''' Raised for SerialPort1 on a thread other than the UI thread. Durchlauf counts accepted lines
+    ''' Raised for SerialPort1 on a thread other than the UI thread, which hands the call on to the
+    ''' UI thread and returns; there the port may have closed meanwhile. Durchlauf counts accepted lines
     ''' from 0 to 4. When a call starts with Durchlauf 3, the counter is stored in ende. After the
     ''' line is read with Durchlauf 2, it is stored in start. So the two stamps lie about one line
     ''' interval apart. On the fourth line diff is recomputed and Durchlauf starts again at 0.
@@ -462,6 +463,10 @@ Public Class Hintergrund
         Static Durchlauf As Integer
         Dim Startlaufzeit, Ende3, Freq2 As Long
 
+        If InvokeRequired Then
+            BeginInvoke(New SerialDataReceivedEventHandler(AddressOf SerialPort_DataReceived), sender, e)
+            Exit Sub
+        End If
         IncomingData = True
         QueryPerformanceCounter(Startlaufzeit)
 
@@ -471,7 +476,7 @@ Public Class Hintergrund
 
         ' More than 30 bytes must be waiting. Smaller chunks leave the call and stay buffered for
         ' a later event. A failed ReadLine keeps the previous content of daten.
-        If SerialPort1.BytesToRead > 30 Then
+        If SerialPort1.IsOpen AndAlso SerialPort1.BytesToRead > 30 Then
             Try
                 daten = SerialPort1.ReadLine
             Catch ex As Exception

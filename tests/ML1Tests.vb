@@ -1,3 +1,5 @@
+Imports System.Threading
+
 ''' <summary>
 ''' The ML1 logger on the port the user picks: its lines through the program's own joins, and the
 ''' rules they rest on.
@@ -22,6 +24,39 @@ Public Class ML1Tests
             Dim wert As Werte = Feld(f, "wert")
             ' 50 mV on the 100 mV scale: the tick labelled 50.
             Assert.Equal(50 + 1.5F * Messbereich(f), wert.LinieK1(0).Y, 2)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Zeile_vom_Empfangsthread_wird_im_Fensterthread_verarbeitet()
+        ' SerialPort raises DataReceived on a worker thread; the window's controls and bmp are the
+        ' UI thread's.
+        Using Leitung As New Pty, f As Hintergrund = Neues_Fenster()
+            Port_wählen(f, Leitung.Port)
+            Leitung.Senden("#16.12.26 14:05:30 1D2A087 +05000 -01234" & vbCrLf)
+            Warten(Function() f.SerialPort1.BytesToRead >= 40)
+            Geschrieben.Clear()
+            Dim Fehler As Exception = Nothing
+            Dim Empfang As New Thread(Sub()
+                                          Try
+                                              Rufe(f, "SerialPort_DataReceived", f.SerialPort1, Nothing)
+                                          Catch ex As Exception
+                                              Fehler = ex
+                                          End Try
+                                      End Sub)
+            Control.CheckForIllegalCrossThreadCalls = True
+            Try
+                Empfang.Start()
+                Empfang.Join()
+            Finally
+                Control.CheckForIllegalCrossThreadCalls = False
+            End Try
+            Assert.Null(Fehler)
+            Warten(Function()
+                       Application.DoEvents()
+                       Return Geschrieben.Contains("14:05:30")
+                   End Function)
+            Alle_geschrieben("50.0", "-0.123")
         End Using
     End Sub
 

@@ -2,8 +2,9 @@
 ' LogPlot20.exe, unchanged, after patching with Harmony: (1) the ReceivedBytesThreshold setter,
 ' which throws, keeps the value instead; (2) SerialPortStream.SetSignal, which throws on a
 ' pseudo-terminal for want of modem lines, is skipped; (3) after SerialPort.Open a background thread
-' raises DataReceived, which Mono never raises, on the thread that opened the port, while the port
-' is open and new bytes, at least ReceivedBytesThreshold of them, wait.
+' raises DataReceived, which Mono never raises, on itself, a thread other than the one that opened
+' the port, as .NET does, while the port is open and new bytes, at least ReceivedBytesThreshold of
+' them, wait.
 Imports System.IO
 Imports System.IO.Ports
 Imports System.Reflection
@@ -46,10 +47,8 @@ Public Module Starter
     Private Sub Nach_Open(__instance As SerialPort)
         Dim Port As SerialPort = __instance
         Dim Strom As Stream = Port.BaseStream
-        Dim Kontext As SynchronizationContext = SynchronizationContext.Current
         Dim Melden As MethodInfo = AccessTools.Method(GetType(SerialPort), "OnDataReceived", {GetType(SerialDataReceivedEventArgs)})
         Dim Ereignis = CType(AccessTools.Constructor(GetType(SerialDataReceivedEventArgs), {GetType(SerialData)}).Invoke({SerialData.Chars}), SerialDataReceivedEventArgs)
-        Dim Aufruf As SendOrPostCallback = Sub(x) If Port.IsOpen Then Melden.Invoke(Port, {Ereignis})
         Dim Beobachter As New Thread(
             Sub()
                 Dim Gemeldet As Integer = 0
@@ -61,7 +60,7 @@ Public Module Starter
                         Dim Wert As StrongBox(Of Integer) = Nothing
                         If Schwellen.TryGetValue(Port, Wert) Then Schwelle = Wert.Value
                         If Wartend >= Schwelle AndAlso Wartend <> Gemeldet Then
-                            If Kontext Is Nothing Then Aufruf(Nothing) Else Kontext.Send(Aufruf, Nothing)
+                            Melden.Invoke(Port, {Ereignis})
                             Gemeldet = Port.BytesToRead
                         ElseIf Wartend < Gemeldet Then
                             Gemeldet = Wartend
