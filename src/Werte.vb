@@ -183,10 +183,10 @@ Public Class Werte
         Next
     End Sub
     Public Sub Lösch_Linien_kopieren()
-        ' Arrays are reference types, so this shares the arrays instead of copying them. Later
-        ' changes to LinieK1 and LinieK2 show up in the lösch arrays too.
-        LinieK1_lösch = LinieK1
-        LinieK2_lösch = LinieK2
+        ' Copies the points, so the lösch arrays keep this curve while Linien_schieben moves the
+        ' live ones.
+        Array.Copy(LinieK1, LinieK1_lösch, LinieK1.Length)
+        Array.Copy(LinieK2, LinieK2_lösch, LinieK2.Length)
     End Sub
     Public Sub Linien_schieben()
         Dim z As Short

@@ -61,6 +61,19 @@ Public Class ML1Tests
     End Sub
 
     <Fact>
+    Public Sub Löschlinien_behalten_die_alte_Kurve()
+        Dim wert As New Werte
+        wert.Linien_initialisieren_K1_K2(600, 400)
+        wert.LinieK1(0).Y = 50
+        wert.LinieK2(0).Y = 70
+        wert.Lösch_Linien_kopieren()
+        wert.Linien_schieben()
+        wert.LinieK1(0).Y = 10
+        Assert.Equal({50.0F, 200.0F}, wert.LinieK1_lösch.Take(2).Select(Function(p) p.Y))
+        Assert.Equal({70.0F, 200.0F}, wert.LinieK2_lösch.Take(2).Select(Function(p) p.Y))
+    End Sub
+
+    <Fact>
     Public Sub Kurze_Zeilen_werden_verworfen()
         Using f As Hintergrund = Neues_Fenster()
             Assert.False(Rufe(f, "Daten_Auswerten_MiniLog1", "#16.12.26 14:05:30 1D2A087 +0500"))
