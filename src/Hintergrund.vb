@@ -299,10 +299,10 @@ Public Class Hintergrund
 
     ''' <summary>
     ''' Counts 1, 2, 3. After fr-FR is shown it drops to 0, so the next click gives 1 and de-DE
-    ''' again.
+    ''' again; Mod 3 gives 1 too when fr-FR came from the settings and left sprache_i at 3.
     ''' </summary>
     Private Sub PictureBox1_Click(sender As System.Object, e As System.EventArgs) Handles PictureBox1.Click
-        sprache_i = sprache_i + 1
+        sprache_i = sprache_i Mod 3 + 1
         Sprache_Fahne_wählen()
         If sprache_i >= 3 Then sprache_i = 0
         ToolTip1.SetToolTip(cmb_com, My.Resources.String9 & " " & My.Resources.String2)
