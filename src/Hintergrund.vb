@@ -475,11 +475,12 @@ Public Class Hintergrund
         End If
 
         ' More than 30 bytes must be waiting. Smaller chunks leave the call and stay buffered for
-        ' a later event. A failed ReadLine keeps the previous content of daten.
+        ' a later event. A failed ReadLine leaves the call too.
         If SerialPort1.IsOpen AndAlso SerialPort1.BytesToRead > 30 Then
             Try
                 daten = SerialPort1.ReadLine
             Catch ex As Exception
+                Exit Sub
             End Try
         Else
             Exit Sub
