@@ -1204,6 +1204,10 @@ Public Class Hintergrund
                 If K4Messbereich_int = 0 Then DS.MessbereichK2 = 4
                 If K4Messbereich_int = 1 Then DS.MessbereichK2 = 5
                 If K4Messbereich_int = 2 Then DS.MessbereichK2 = 6
+            ElseIf ML2KanalAktiv(3) Then
+                If K3Messbereich_int = 0 Then DS.MessbereichK2 = 4
+                If K3Messbereich_int = 1 Then DS.MessbereichK2 = 5
+                If K3Messbereich_int = 2 Then DS.MessbereichK2 = 6
             End If
         ElseIf ML2KanalAktiv(3) Then
             If K3Messbereich_int = 0 Then DS.MessbereichK1 = 4
