@@ -1374,13 +1374,13 @@ Public Class Hintergrund
 
     ''' <summary>
     ''' Collects readings in batterie and returns the rounded mean of its first anzahl entries plus
-    ''' one. For example, 40, 41 and 42 give 41 + 1 = 42. anzahl stops growing at 19; after that the
+    ''' one. For example, 40, 41 and 42 give 41 + 1 = 42. anzahl stops growing at 20; after that the
     ''' oldest entry is shifted out.
     ''' </summary>
     Private Function Batterie_berechnen(wert As Integer)
         Static anzahl As Integer
         Dim batsum As Integer
-        If anzahl < 19 Then
+        If anzahl < 20 Then
             batterie(anzahl) = wert
             anzahl += 1
         Else
