@@ -1350,23 +1350,30 @@ Public Class Hintergrund
             Call Zeichnen(Punktzähler)
             ' Draws straight onto the form. The BackgroundImage copy below keeps the picture after
             ' a repaint.
-            Me.CreateGraphics.DrawImage(bmp, position.X1, position.Y1)
+            Using Fenster As Graphics = Me.CreateGraphics
+                Fenster.DrawImage(bmp, position.X1, position.Y1)
+            End Using
 
 
             ' At a 100 ms interval the background copy is renewed only every 20th frame, about
             ' every 2 s; otherwise every frame. A new Bitmap is made so that later drawing into
-            ' bmp leaves the background unchanged.
+            ' bmp leaves the background unchanged; the copy it replaces is released.
             If diff = 100 Then
                 Bildzähler = Bildzähler + 1
                 If Bildzähler = 20 Then
+                    If BackgroundImage IsNot Nothing Then BackgroundImage.Dispose()
                     BackgroundImage = New Bitmap(bmp)
                     Bildzähler = 0
                 End If
             Else
+                If BackgroundImage IsNot Nothing Then BackgroundImage.Dispose()
                 BackgroundImage = New Bitmap(bmp)
             End If
         Else
-            If Punktzähler = 0 Then BackgroundImage = New Bitmap(bmp)
+            If Punktzähler = 0 Then
+                If BackgroundImage IsNot Nothing Then BackgroundImage.Dispose()
+                BackgroundImage = New Bitmap(bmp)
+            End If
             Daten_auswerten(SerialPort1.ReadLine)
             Daten_aufbereiten()
         End If
