@@ -1474,6 +1474,8 @@ Public Class Hintergrund
             If aufruf_zeichnen > 9 Then
                 aufruf_zeichnen = 0
             End If
+            ' The previous frame's Graphics has served Senkrechte_init until now.
+            If zeichenfläche IsNot Nothing Then zeichenfläche.Dispose()
             zeichenfläche = Graphics.FromImage(bmp)
 
             zeichenfläche.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
