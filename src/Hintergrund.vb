@@ -2013,6 +2013,10 @@ Public Class Hintergrund
             Rechteck = New Rectangle(665, 0, 132, 407)
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
         End With
+        ' Made anew for every frame, so released with it.
+        For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, LCDFont2ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont, sf}
+            Mittel.Dispose()
+        Next
     End Sub
 
     ''' <summary>
@@ -2248,6 +2252,10 @@ Public Class Hintergrund
 
             .DrawString(" Build " & "013", New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
         End With
+        ' Made anew for every frame, so released with it.
+        For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, LCDFont2ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont}
+            Mittel.Dispose()
+        Next
     End Sub
 
     ''' <summary>
