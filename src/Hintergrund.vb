@@ -2333,6 +2333,9 @@ Public Class Hintergrund
             v_tuer_path.CenterColor = Color.DodgerBlue
             v_tuer_path.SurroundColors = v_blau
             .FillPath(v_tuer_path, v_tuer)
+            For Each Mittel As IDisposable In New IDisposable() {v_grau_path, v_tuer_path, v_rahmen, v_tuer}
+                Mittel.Dispose()
+            Next
         End With
     End Sub
 
@@ -2387,6 +2390,9 @@ Public Class Hintergrund
             v_tuer_path.CenterColor = Color.OrangeRed
             v_tuer_path.SurroundColors = v_rot
             .FillPath(v_tuer_path, v_tuer)
+            For Each Mittel As IDisposable In New IDisposable() {v_grau_path, v_tuer_path, v_rahmen, v_tuer}
+                Mittel.Dispose()
+            Next
         End With
     End Sub
 
