@@ -453,8 +453,8 @@ Public Class Hintergrund
     End Function
 
     ''' <summary>
-    ''' Raised for SerialPort1 on a thread other than the UI thread, which hands the call on to the
-    ''' UI thread and returns; there the port may have closed meanwhile. Durchlauf counts accepted lines
+    ''' Raised for SerialPort1 on a thread other than the UI thread; that call hands itself on to the
+    ''' UI thread and returns, and by then the port may have closed. Durchlauf counts accepted lines
     ''' from 0 to 4. When a call starts with Durchlauf 3, the counter is stored in ende. After the
     ''' line is read with Durchlauf 2, it is stored in start. So the two stamps lie about one line
     ''' interval apart. On the fourth line diff is recomputed and Durchlauf starts again at 0.
