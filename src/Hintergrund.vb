@@ -137,11 +137,6 @@ Public Class Hintergrund
         SerialPort1.Close()
         SerialPort1.Dispose()
     End Sub
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
-
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
-
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
 
     Private Sub Hintergrund_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         ' Display-Faktor für hohe Auflösungen
@@ -1558,7 +1553,6 @@ Public Class Hintergrund
 
             .FillRectangle(FührungBrush, position.AnzeigeX1, position.Y1, Me.Width - position.AnzeigeX1 - position.X1 - 2, position.Plotthöhe)
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(LSchatten, position.X1, position.Y1, Me.Width - position.X1 - 1, position.Y1)
             .DrawLine(LSchatten2, position.X1 + 1, position.Y1 + 1, Me.Width - position.X1 - 2, position.Y1 + 1)
 
@@ -1591,7 +1585,6 @@ Public Class Hintergrund
 
             .DrawLine(RSchatten, position.Plottbreite + 2 * position.Panelbreite + 2 * position.Skalabreite, position.Y1, position.Plottbreite + 2 * position.Panelbreite + 2 * position.Skalabreite, position.Plotthöhe + position.Y1 - 2)
             .DrawLine(RSchatten2, position.Plottbreite + 2 * position.Panelbreite + 2 * position.Skalabreite - 1, position.Y1 + 1, position.Plottbreite + 2 * position.Panelbreite + 2 * position.Skalabreite - 1, position.Plotthöhe + position.Y1 - 2)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
 
             Rechteck = New Drawing.Rectangle(position.AnzeigeX1 + 28, position.Y1 + 40, 105, 18)
             Dim stringformat As New System.Drawing.StringFormat
@@ -1599,24 +1592,14 @@ Public Class Hintergrund
             stringformat.LineAlignment = StringAlignment.Center
             .DrawString("elektronik", New Drawing.Font("Arial", 20, FontStyle.Bold, GraphicsUnit.Pixel), Brushes.White, Rechteck, stringformat)
             .DrawString(" melsalin", New Drawing.Font("Arial", 20, FontStyle.Bold, GraphicsUnit.Pixel), Brushes.White, position.AnzeigeX1, position.Y1 + 22)
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(LSchatten, position.Plottbreite + 1 + 2 * position.Panelbreite + 2 * position.Skalabreite, position.Y1, position.Plottbreite + 1 + 2 * position.Panelbreite + 2 * position.Skalabreite, position.Plotthöhe + position.Y1 - 1)
             .DrawLine(LSchatten2, position.Plottbreite + 2 + 2 * position.Panelbreite + 2 * position.Skalabreite, position.Y1 + 1, position.Plottbreite + 2 + 2 * position.Panelbreite + 2 * position.Skalabreite, position.Plotthöhe + position.Y1 - 2)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(LSchatten2, Me.Width - position.X1 - 1, position.Y1, Me.Width - position.X1 - 1, Me.Height - position.Y1 - 1)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(LSchatten, Me.Width - position.X1 - 2, position.Y1 + 1, Me.Width - position.X1 - 2, Me.Height - position.Y1 - 2)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(LSchatten2, position.X1, position.Plotthöhe + position.Y1 - 1, Me.Width - position.X1 - 1, position.Plotthöhe + position.Y1 - 1)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(LSchatten, position.X1 + 1, position.Plotthöhe + position.Y1 - 2, Me.Width - position.X1 - 2, position.Plotthöhe + position.Y1 - 2)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
         End With
     End Sub
 
@@ -1631,9 +1614,7 @@ Public Class Hintergrund
             .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
             For löcher = 0 To 28
                 zeichenfläche.DrawEllipse(Pens.Gray, wert.Loch(löcher).X - iLöcher * 2, wert.Loch(löcher).Y, 6, 6)
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                 Call Langloch(wert.Loch(löcher).X - iLöcher * 2, wert.Loch(löcher).Y + 543, Pens.Gray)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             Next
             lauf = New Rectangle(0, 0, Me.Width, Me.Height)
             .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
@@ -1680,13 +1661,11 @@ Public Class Hintergrund
         With zeichenfläche
             Dim lauf As Rectangle = New Rectangle(position.X1 + 2, position.Y1 + 25, position.Plottbreite - 2, position.Plotthöhe - 45)
             .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             For linien = 0 To 6
                 For x = AkXStart + 2 To position.Plottbreite + 12 Step 12
                     .DrawLine(LS, x - (SchritteH - 1) * 2, akYStart + linien * Versch, x - (SchritteH - 1) * 2 + 3, akYStart + linien * Versch)
                 Next
             Next
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             If SchritteH = 6 Then SchritteH = 0
             lauf = New Rectangle(0, 0, Me.Width, Me.Height)
             .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
@@ -1764,10 +1743,8 @@ Public Class Hintergrund
                     ' Ticks lie 1.5 × Messbereich1 apart from y 50, with a guide line halfway
                     ' between. Messbereich1 60 gives ticks at 50, 140, 230, 320 and 410.
                     .DrawLine(stift, CInt(position.LinieK1X1), CInt(i * (1.5 * Messbereich1) + 50), CInt(position.LinieK1X1 + 4), CInt(i * (1.5 * Messbereich1) + 50))
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     .DrawLine(stift, CInt(position.LinieK1X1), CInt(i * (1.5 * Messbereich1) + 50 + (1.5 * Messbereich1 / 2)),
                                       CInt(position.LinieK1X1 + position.Skalabreite - 4), CInt(i * (1.5 * Messbereich1) + 50 + (1.5 * Messbereich1 / 2))) ' Führungslinie im Plot
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     Dim Werte As String
                     If Math.Abs(Werte1(i)) < 10 Then
                         Werte = Format(Werte1(i), "##0.00")
@@ -1786,25 +1763,19 @@ Public Class Hintergrund
                         ElseIf Werte.Length = 2 Then
                             Werte = " " & Werte
                         End If
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                         .DrawString(" " & Werte, wertfont1, BeschriftungsBrush1,
                                     CInt(position.LinieK1X1 + 2), CInt(i * (1.5 * Messbereich1) + 50) - 8)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     Else
                         If Werte.Length = 2 Then
                             Werte = "  " & Werte 'Zahl und Einheit ausrichten
                         ElseIf Werte.Length = 3 Then
                             Werte = " " & Werte 'Zahl und Einheit ausrichten
                         End If
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                         .DrawString(Werte, wertfont1, BeschriftungsBrush1,
                                     CInt(position.LinieK1X1 + 3), CInt(i * (1.5 * Messbereich1) + 50) - 8)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     End If
                 Next i
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                 .DrawString(einheit, wertfont1, BeschriftungsBrush1, (position.SchriftK1X1 + 3), 17)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             End With
             If zähler = 9 Then zähler = 0
         Catch ex As Exception
@@ -1870,10 +1841,8 @@ Public Class Hintergrund
             With zeichenfläche
                 For i As Int16 = 0 To 4
                     .DrawLine(stift, CInt(position.LinieK2X1), CInt(i * (1.5 * Messbereich2) + 50), CInt(position.LinieK2X1 + 4), CInt(i * (1.5 * Messbereich2) + 50))
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     .DrawLine(stift, CInt(position.LinieK2X1), CInt(i * (1.5 * Messbereich2) + 50 + (1.5 * Messbereich2 / 2)),
                               CInt(position.LinieK2X1 + position.Skalabreite - 4), CInt(i * (1.5 * Messbereich2) + 50 + (1.5 * Messbereich2 / 2))) ' Führungslinie im Plot
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     Dim Werte As String
                     If Math.Abs(Werte2(i)) < 10 Then
                         Werte = Format(Werte2(i), "##0.00")
@@ -1889,25 +1858,19 @@ Public Class Hintergrund
                         ElseIf Werte.Length = 2 Then
                             Werte = " " & Werte
                         End If
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                         .DrawString(" " & Werte, wertfont2, BeschriftungsBrush2,
                                     CInt(position.LinieK2X1 + 2), CInt(i * (1.5 * Messbereich2) + 50) - 8)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     Else
                         If Werte.Length = 2 Then
                             Werte = "  " & Werte 'Zahl und Einheit ausrichten
                         ElseIf Werte.Length = 3 Then
                             Werte = " " & Werte 'Zahl und Einheit ausrichten
                         End If
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                         .DrawString(Werte, wertfont2, BeschriftungsBrush2,
                                     CInt(position.LinieK2X1 + 3), CInt(i * (1.5 * Messbereich2) + 50) - 8)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                     End If
                 Next i
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
                 .DrawString(einheit, wertfont2, BeschriftungsBrush2, position.SchriftK2X1 + 3, 17)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             End With
             If zähler = 9 Then zähler = 0
         Catch ex As Exception
@@ -1985,12 +1948,10 @@ Public Class Hintergrund
             .DrawString(wert.MesswertK2_ML2, LCDFont1ML2, FührungBrush, MW2Rect, sf)
 
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawString(My.Resources.String11, New Drawing.Font("Arial", 16, FontStyle.Bold, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 4, position.Y1 + 10 + 80 + 165 + 25 - 20)
             .FillRectangle(BrushK1, position.AnzeigeX1 + 5, position.Y1 + 10 + 80 + 165 + 25, position.AnzeigeBreite - 5, 28)
             .DrawString(DS.DatumTag, UFont, FührungBrush, position.AnzeigeX1 + 21, position.Y1 + 120 + 137.5 + 25)
             .FillRectangle(BrushK1, position.AnzeigeX1 + 5, position.Y1 + 10 + 80 + 165 + 25 + 36, position.AnzeigeBreite - 5, 28)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
 
             Dim tmp() As String
 
@@ -2005,11 +1966,9 @@ Public Class Hintergrund
 
             Dim Rechteck As Rectangle = New Rectangle(666, 540, 130, 20)
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawString("LogPlot 2.0", MessbereichFont2, ScalaBrush, position.AnzeigeX1 + 13, 543)
 
             .DrawString(" Build " & "013", New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             Rechteck = New Rectangle(665, 0, 132, 407)
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
         End With
@@ -2263,7 +2222,6 @@ Public Class Hintergrund
     ''' drops to Default. Otherwise the High setting from Zeichnen stays.
     ''' </summary>
     Private Sub Linien_zeichnen()
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
         Dim pen1 As New Pen(Color.Blue, 2)
         Dim pen2 As New Pen(Color.Red, 2)
         If d < diff Then
@@ -2281,7 +2239,6 @@ Public Class Hintergrund
             Call Zeiger_K1_Zeichnen()
             Call Zeiger_K2_Zeichnen()
         End With
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
     End Sub
 
     ''' <summary>
@@ -2306,7 +2263,6 @@ Public Class Hintergrund
             If PY + 12 > 540 + 13 Then
                 PY = 540
             End If
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             With v_rahmen
                 .AddLine(PX, PY + 1, PX + 3, PY - 2)
                 .AddLine(PX + 3, PY - 2, PX + 15, PY - 2)
@@ -2314,19 +2270,16 @@ Public Class Hintergrund
                 .AddLine(PX + 15, PY - 5, PX + 3, PY - 5)
                 .AddLine(PX + 3, PY - 5, PX - 3, PY + 1)
             End With
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             Dim v_grau_path As New Drawing2D.PathGradientBrush(v_rahmen)
             v_grau_path.CenterColor = Color.Black
             v_grau_path.SurroundColors = V_Schwarz
             .FillPath(v_grau_path, v_rahmen)
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             With v_tuer
                 .AddLine(PX + 15, PY - 6, PX + 53, PY - 19)
                 .AddLine(PX + 53, PY - 19, PX + 53, PY + 10)
                 .AddLine(PX + 53, PY + 10, PX + 15, PY - 3)
             End With
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             .DrawLine(Pens.Silver, PX + 52, PY, PX + 69, PY)
 
             Dim v_tuer_path As New Drawing2D.PathGradientBrush(v_tuer)
@@ -2363,7 +2316,6 @@ Public Class Hintergrund
                 PY = 540
             End If
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             With v_rahmen
                 .AddLine(PX, PY + 1, PX + 3, PY - 2)
                 .AddLine(PX + 3, PY - 2, PX + 76, PY - 2)
@@ -2371,19 +2323,16 @@ Public Class Hintergrund
                 .AddLine(PX + 76, PY - 5, PX + 3, PY - 5)
                 .AddLine(PX + 3, PY - 5, PX - 3, PY + 1)
             End With
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             Dim v_grau_path As New Drawing2D.PathGradientBrush(v_rahmen)
             v_grau_path.CenterColor = Color.Black
             v_grau_path.SurroundColors = V_Schwarz
             .FillPath(v_grau_path, v_rahmen)
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             With v_tuer
                 .AddLine(PX + 76, PY - 6, PX + 114, PY - 19)
                 .AddLine(PX + 114, PY - 19, PX + 114, PY + 10)
                 .AddLine(PX + 114, PY + 10, PX + 76, PY - 3)
             End With
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
             'tür_linie
             .DrawLine(Pens.Silver, PX + 114, PY, PX + 131, PY)
             Dim v_tuer_path As New Drawing2D.PathGradientBrush(v_tuer)
@@ -2403,7 +2352,6 @@ Public Class Hintergrund
     ''' </summary>
     Private Sub Senkrechte_init()
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
         anz_linien += 1
         ReDim Preserve Senk_Linien_X(anz_linien - 1)
         ReDim Preserve Senk_Zeit(anz_linien - 1)
@@ -2411,10 +2359,8 @@ Public Class Hintergrund
         Dim zeit As String = wert.Time
         If wert.Time.Contains(" ") Then zeit = wert.Time.Substring(0, wert.Time.IndexOf(" "))
         Senk_Zeit(anz_linien - 1) = zeit
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
 
 
-#Disable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
         zeichenfläche.DrawLine(Pens.Black, Senk_Linien_X(anz_linien - 1), 30, Senk_Linien_X(anz_linien - 1), 30 + 540)
 
         If diff = 100 Or diff = 500 Then
@@ -2452,7 +2398,6 @@ Public Class Hintergrund
             ReDim Preserve Senk_Linien_X(anz_linien - 1)
             ReDim Preserve Senk_Zeit(anz_linien - 1)
         End If
-#Enable Warning BC42105 ' Funktion hat nicht alle Codepfade geprüft, Rückgabewert ist eventuell nicht festgelegt worden
     End Sub
 
     Private Sub Sound_Change()
