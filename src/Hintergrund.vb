@@ -18,8 +18,7 @@ Public Class Hintergrund
     Dim wert As New Werte
 
     ''' <summary>
-    ''' Shown in the window title. Messwerte_schreiben and Messwerte_schreiben_ML2 draw the same
-    ''' number as a literal, so a change needs all three places.
+    ''' Shown in the window title and at the foot of both readouts.
     ''' </summary>
     Const Build As String = "013"
 
@@ -1968,7 +1967,7 @@ Public Class Hintergrund
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
             .DrawString("LogPlot 2.0", MessbereichFont2, ScalaBrush, position.AnzeigeX1 + 13, 543)
 
-            .DrawString(" Build " & "013", New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
+            .DrawString(" Build " & Build, New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
             Rechteck = New Rectangle(665, 0, 132, 407)
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
         End With
@@ -2209,7 +2208,7 @@ Public Class Hintergrund
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
             .DrawString("LogPlot 2.0", MessbereichFont2, ScalaBrush, position.AnzeigeX1 + 13, 543)
 
-            .DrawString(" Build " & "013", New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
+            .DrawString(" Build " & Build, New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
         End With
         ' Made anew for every frame, so released with it.
         For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, LCDFont2ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont}
