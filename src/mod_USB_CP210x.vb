@@ -100,9 +100,8 @@ Module mod_USB_CP210x
                 '   Here we just retrieve the description for the device
                 '   Refer to Silicon Labs Programmer's Guide for information on how   to retrieve the
                 '   Serial Number, Manufacturer String and VID/PID
-                Option_Flags.Value = 1
-                ' Option 1 is CP210x_RETURN_DESCRIPTION, so PH receives the product description
-                ' and not the serial number.
+                ' PH receives the product description and not the serial number.
+                Option_Flags.Value = CP210x_RETURN_DESCRIPTION
                 Status = GetProductString(DevNum, PH, Option_Flags)
 
                 ' Überprüfung, ob ML2 angeschlossen ist
@@ -124,16 +123,12 @@ Module mod_USB_CP210x
         Dim PH As CP210x_DEVICE_STRING
         Dim Length As Byte
         Dim HandleID As CPHANDLE
-        Dim MaxChar As Integer = 255
-        Dim LengthLeft As Integer = 0
         Dim DevNum, Option_Flags As DWORD
-        Dim ML2_Search_Count As Integer = 0
         Dim ConvertToASCII As BOOL
         Dim USB_ML2_Port As String = ""
         Dim serialnumber As String
         ' Register abfragen in 
         ' HKEY_LOCAL_MACHINE\\System\\CurrentControlSet\\Enum\\USB\\VID_10C4&PID_83E3\\SN_ML220xxxxxxxxxx\Device Parameters\PortName eintragen
-        Dim MLPort As String = ""
 
         Dim NumDevs As DWORD
         Dim Status As CP210x_STATUS
@@ -160,7 +155,7 @@ Module mod_USB_CP210x
                 '   Here we just retrieve the description for the device
                 '   refer to Silicon Labs Programmer's Guide for information on how to  retrieve the
                 '   Serial Number String, Manufacturer String and VID/PID
-                Option_Flags.Value = 1
+                Option_Flags.Value = CP210x_RETURN_DESCRIPTION
                 Status = GetProductString(DevNum, PH, Option_Flags)
 
                 ' Überprüfung, ob ML2 angeschlossen ist
