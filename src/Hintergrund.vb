@@ -661,8 +661,6 @@ Public Class Hintergrund
 
         If (Not IsML2) AndAlso (RangeK1.Value <= RangeK1.Minimum) Then RangeK1.Value = RangeK1.Minimum
 
-        Static temp1 As Double
-        temp1 = 0
         Select Case RangeK1.Value
             Case 0
                 TextBox1.Text = "10 µV"
@@ -699,10 +697,10 @@ Public Class Hintergrund
         BeschriftungK1(3) = ((-0.5) * faktork1)
         BeschriftungK1(4) = ((-1) * faktork1)
         position.Versatz_Skala1 = 0
-        ' temp1 is always 0 here, so Skala_K1_anpassen only recentres the offset to 30000 and
-        ' records the range. If the offset was off centre, this fires VerschiebungK1_ValueChanged,
-        ' which rewrites the labels with offset 0.
-        Skala_K1_anpassen(temp1, RangeK1.Value)
+        ' With 0, Skala_K1_anpassen only recentres the offset to 30000 and records the range. If
+        ' the offset was off centre, this fires VerschiebungK1_ValueChanged, which rewrites the
+        ' labels with offset 0.
+        Skala_K1_anpassen(0, RangeK1.Value)
     End Sub
 
     Private Sub RangeK2_ValueChanged(sender As System.Object, e As System.EventArgs) Handles RangeK2.ValueChanged
@@ -711,8 +709,6 @@ Public Class Hintergrund
         'wiedergeben zu können.
         If (Not IsML2) AndAlso (RangeK2.Value <= RangeK2.Minimum) Then RangeK2.Value = RangeK2.Minimum
 
-        Static temp1 As Double
-        temp1 = 0
         Select Case RangeK2.Value
             Case 0
                 TextBox2.Text = "10 µV"
@@ -749,7 +745,7 @@ Public Class Hintergrund
         BeschriftungK2(3) = ((-0.5) * faktork2)
         BeschriftungK2(4) = ((-1) * faktork2)
         position.Versatz_Skala2 = 0
-        Skala_K2_anpassen(temp1, RangeK2.Value) 'Wenn Bereich verändert, dann Versatz rausnehmen und Messwert wieder auf Grundstand
+        Skala_K2_anpassen(0, RangeK2.Value) 'Wenn Bereich verändert, dann Versatz rausnehmen und Messwert wieder auf Grundstand
     End Sub
 
     ''' <summary>
