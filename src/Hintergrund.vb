@@ -348,28 +348,27 @@ Public Class Hintergrund
     Private Sub ComChange()
         Static clickcount As Integer = 0
 
-        Dim dr As System.IO.Ports.SerialPort = SerialPort1
-        If dr.IsOpen Then
-            dr.ReadExisting()
-            dr.Close()
+        If SerialPort1.IsOpen Then
+            SerialPort1.ReadExisting()
+            SerialPort1.Close()
         End If
 
         If ML2Selected Then
-            dr.PortName = ML2PortName
+            SerialPort1.PortName = ML2PortName
 
             ' ML2 mode uses 115200 baud, RTS handshake, a 393,216-byte (384 KiB) read buffer and a
             ' 10 s read timeout.
-            dr.DataBits = 8
-            dr.StopBits = IO.Ports.StopBits.One
-            dr.Encoding = System.Text.Encoding.ASCII
-            dr.Parity = System.IO.Ports.Parity.None
-            dr.ReadTimeout = 10000
-            dr.ReadBufferSize = 393216
-            dr.BaudRate = 115200
-            dr.Handshake = System.IO.Ports.Handshake.RequestToSend
+            SerialPort1.DataBits = 8
+            SerialPort1.StopBits = IO.Ports.StopBits.One
+            SerialPort1.Encoding = System.Text.Encoding.ASCII
+            SerialPort1.Parity = System.IO.Ports.Parity.None
+            SerialPort1.ReadTimeout = 10000
+            SerialPort1.ReadBufferSize = 393216
+            SerialPort1.BaudRate = 115200
+            SerialPort1.Handshake = System.IO.Ports.Handshake.RequestToSend
             IsML2 = True
         Else
-            dr.PortName = txt_com.Text
+            SerialPort1.PortName = txt_com.Text
             IsML2 = False
             SerialPort1.BaudRate = 19200
             SerialPort1.DtrEnable = True
