@@ -871,9 +871,7 @@ Public Class Hintergrund
         Static Batterie_alt As Integer
         Dim laenge As Long
         Dim batteriespannung As String
-        Dim valid As Boolean
-        valid = False
-        If eingang.Length < 36 Then Return valid
+        If eingang.Length < 36 Then Return False
         DS.datenzeile = eingang.Substring(1, eingang.Length - 1)
         batteriespannung = DS.datenzeile.Substring(22, 3)
         range_k1 = DS.RangeK1
@@ -1287,7 +1285,7 @@ Public Class Hintergrund
         If CDbl("&H" & wert.Substring(0, 1)) < 8 Then
             berechnet = CDbl("&H" & wert)
         Else
-            berechnet = CDbl("&H" & wert) - CDbl("&HFFFFF")
+            berechnet = CDbl("&H" & wert) - &HFFFFF
         End If
 
         If Range = 0 Then
@@ -1695,7 +1693,7 @@ Public Class Hintergrund
             zähler += 1
             For i As Int16 = 0 To 4
                 'Beschriftung wird übernommen und wenn nötig verändert
-                Werte1(i) = CDbl(BeschriftungK1(i))
+                Werte1(i) = BeschriftungK1(i)
             Next i
             If Math.Abs(Werte1(4)) >= 1000000 Then 'ab hier 1000000 pro range
                 einheit = " V"                        'auf "V" umstellen
@@ -1799,7 +1797,7 @@ Public Class Hintergrund
             zähler += 1
             For i As Int16 = 0 To 4
                 'Beschriftung wird übernommen und wenn nötig verändert
-                Werte2(i) = CDbl(BeschriftungK2(i))
+                Werte2(i) = BeschriftungK2(i)
             Next i
             If Math.Abs(Werte2(4)) >= 1000000 Then 'ab hier 1000000 pro range
                 einheit = " V"                        'auf "V" umstellen
