@@ -70,10 +70,10 @@ Public Class Hintergrund
     Private alt_range_k1, alt_range_k2 As Short
     ''' <summary>
     ''' start and ende are performance-counter stamps about one line apart. diff is the snapped
-    ''' packet interval in ms and stays 0 until first measured. d is the time the last DataReceived
-    ''' call took, in ms.
+    ''' packet interval in ms and stays 0 until first measured. Bearbeitungszeit is the time the last
+    ''' DataReceived call took, in ms.
     ''' </summary>
-    Private start, ende, freq, diff, d As Long
+    Private start, ende, freq, diff, Bearbeitungszeit As Long
     Private mouse_x As Integer
     Private mouse_y As Integer
     Private daten As String
@@ -454,7 +454,7 @@ Public Class Hintergrund
     ''' </summary>
     Private Sub SerialPort_DataReceived(sender As System.Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
         Static Durchlauf As Integer
-        Dim Startlaufzeit, Ende3, Freq2 As Long
+        Dim Startlaufzeit, Endlaufzeit, Frequenz As Long
 
         If InvokeRequired Then
             BeginInvoke(New SerialDataReceivedEventHandler(AddressOf SerialPort_DataReceived), sender, e)
@@ -494,17 +494,17 @@ Public Class Hintergrund
                 ' accepted line clicks.
                 If sound Then
                     If diff <= 100 AndAlso diff <> 0 Then
-                        Static dumm As Long
-                        If dumm = 0 Then dumm = DateTime.Now.Ticks
+                        Static letzter_Klick As Long
+                        If letzter_Klick = 0 Then letzter_Klick = DateTime.Now.Ticks
                         Dim akt As Long
                         Dim rest As Long
                         akt = DateTime.Now.Ticks
-                        rest = Abs(akt - dumm)
+                        rest = Abs(akt - letzter_Klick)
                         If rest >= 5000000 Then
                             ' Async returns at once, so playing the file does not hold up this
                             ' handler.
                             sndPlaySound(Application.StartupPath & "\Tap.lan", sndplaysoundconstants.Async)
-                            dumm = DateTime.Now.Ticks
+                            letzter_Klick = DateTime.Now.Ticks
                         End If
                     Else
                         sndPlaySound(Application.StartupPath & "\Tap.lan", sndplaysoundconstants.Async)
@@ -545,10 +545,10 @@ Public Class Hintergrund
 
         If Durchlauf = 4 Then Durchlauf = 0
 
-        QueryPerformanceCounter(Ende3)
-        QueryPerformanceFrequency(Freq2)
-        ' d is how long this call took in ms. Linien_zeichnen compares it with diff.
-        d = CLng(Math.Abs((Ende3 - Startlaufzeit) / Freq2) * 1000)
+        QueryPerformanceCounter(Endlaufzeit)
+        QueryPerformanceFrequency(Frequenz)
+        ' Bearbeitungszeit is how long this call took in ms. Linien_zeichnen compares it with diff.
+        Bearbeitungszeit = CLng(Math.Abs((Endlaufzeit - Startlaufzeit) / Frequenz) * 1000)
 
 
     End Sub
@@ -2210,13 +2210,13 @@ Public Class Hintergrund
     End Sub
 
     ''' <summary>
-    ''' When the last line took less time than the packet interval (d &lt; diff), interpolation
-    ''' drops to Default. Otherwise the High setting from Zeichnen stays.
+    ''' When the last line took less time than the packet interval (Bearbeitungszeit &lt; diff),
+    ''' interpolation drops to Default. Otherwise the High setting from Zeichnen stays.
     ''' </summary>
     Private Sub Linien_zeichnen()
         Dim pen1 As New Pen(Color.Blue, 2)
         Dim pen2 As New Pen(Color.Red, 2)
-        If d < diff Then
+        If Bearbeitungszeit < diff Then
             zeichenfläche.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
             zeichenfläche.InterpolationMode = Drawing2D.InterpolationMode.Default
         End If
