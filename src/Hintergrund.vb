@@ -869,7 +869,7 @@ Public Class Hintergrund
     Private Function Daten_Auswerten_MiniLog1(eingang As String) As Boolean
         Static Batteriezeit As Long
         Static Batterie_alt As Integer
-        Dim laenge As Long
+        Dim jetzt As Long
         Dim batteriespannung As String
         If eingang.Length < 36 Then Return False
         DS.datenzeile = eingang.Substring(1, eingang.Length - 1)
@@ -977,12 +977,12 @@ Public Class Hintergrund
         If auf_k2 > 2 Then auf_k2 = 0
 
         If Batteriezeit = 0 Then Batteriezeit = DateTime.Now.Ticks
-        laenge = DateTime.Now.Ticks
+        jetzt = DateTime.Now.Ticks
         ' The battery is re-read every 50,000,000 ticks (5 s), and always while no value is kept
         ' yet. A new value is taken only if it is at most 3 below the last kept one. With 80 kept
         ' and 76 new, 80 stays on display; any rise is taken at once. Batteriezeit moves on in
         ' both cases.
-        If Math.Abs(laenge - Batteriezeit) >= 50000000 Or Batterie_alt = 0 Then
+        If Math.Abs(jetzt - Batteriezeit) >= 50000000 Or Batterie_alt = 0 Then
             Dim spannung As Integer
             spannung = Batterie_berechnen(DS.Batterie_wert(batteriespannung))
             If Batterie_alt <= spannung + 3 Then
@@ -990,7 +990,7 @@ Public Class Hintergrund
                 Batterie_alt = spannung
             Else : wert.Batterie = Batterie_alt
             End If
-            Batteriezeit = laenge
+            Batteriezeit = jetzt
         End If
         wert.Datum = DS.Datum
         wert.Time = DS.Zeit
@@ -1044,9 +1044,9 @@ Public Class Hintergrund
         Dim MwK4 As Double = 0
         Dim DatumObj As Date
         Dim Datumstreifen As String = ""
-        Dim xy(8) As String
+        Dim Felder(8) As String
         Dim Valid As Boolean = False
-        Dim Leerposition1, Leerposition2, Leerposition3, Endposition As Int16
+        Dim Leerposition1, Sternposition, Trennposition, Endposition As Int16
         Dim NaechstesLeer, NaechsterStern As Int16
 
         ML2KanalAktiv(1) = False
@@ -1068,49 +1068,49 @@ Public Class Hintergrund
             'Achtung  Trim löscht evtl. trennende Leerzeichen zwischen den Feldern, deshalb muss der erste Eintrag darauf geprüft sein
             Do
                 Leerposition1 = eingang.IndexOf(" ")
-                Leerposition2 = eingang.IndexOf("*")
-                Leerposition3 = 0
+                Sternposition = eingang.IndexOf("*")
+                Trennposition = 0
                 Endposition = 0
-                If Leerposition1 <> -1 And Leerposition2 <> -1 Then
-                    If Leerposition1 < Leerposition2 Then
-                        Leerposition3 = Leerposition1
+                If Leerposition1 <> -1 And Sternposition <> -1 Then
+                    If Leerposition1 < Sternposition Then
+                        Trennposition = Leerposition1
                     Else
-                        Leerposition3 = Leerposition2
+                        Trennposition = Sternposition
                     End If
                 End If
-                NaechstesLeer = eingang.IndexOf(" ", Leerposition3 + 1)
-                NaechsterStern = eingang.IndexOf("*", Leerposition3 + 1)
+                NaechstesLeer = eingang.IndexOf(" ", Trennposition + 1)
+                NaechsterStern = eingang.IndexOf("*", Trennposition + 1)
                 If NaechstesLeer < NaechsterStern And NaechstesLeer <> -1 Or NaechsterStern = -1 Then Endposition = NaechstesLeer
                 If NaechsterStern < NaechstesLeer And NaechsterStern <> -1 Or NaechstesLeer = -1 Then Endposition = NaechsterStern
                 ' Endposition is used as a length. This works because the remaining text always
-                ' begins with a delimiter (the added space on the first pass), so Leerposition3 is
+                ' begins with a delimiter (the added space on the first pass), so Trennposition is
                 ' 0 on every pass.
-                xy(index) = eingang.Substring(Leerposition3, Endposition).Trim
+                Felder(index) = eingang.Substring(Trennposition, Endposition).Trim
                 eingang = eingang.Substring(Endposition)
                 index += 1
             Loop Until eingang.Length < 5
-            xy(index) = eingang.Trim
-            ' Field layout as read below: xy(0) day and month as DDMM, xy(1) HHMMSS, xy(2) two
-            ' digits added as milliseconds, xy(3) kept in Datumstreifen, xy(4) to xy(7) the four
-            ' channels, xy(8) the battery in hex. A field of the wrong length leaves its parts at
-            ' 0.
+            Felder(index) = eingang.Trim
+            ' Field layout as read below: Felder(0) day and month as DDMM, Felder(1) HHMMSS,
+            ' Felder(2) two digits added as milliseconds, Felder(3) kept in Datumstreifen, Felder(4)
+            ' to Felder(7) the four channels, Felder(8) the battery in hex. A field of the wrong
+            ' length leaves its parts at 0.
             Valid = True
         Else
             Return Valid
         End If
 
         'Datumspruefung
-        If xy(0).Length = 4 Then
-            Tag = xy(0).Substring(0, 2)
-            Monat = xy(0).Substring(2, 2)
+        If Felder(0).Length = 4 Then
+            Tag = Felder(0).Substring(0, 2)
+            Monat = Felder(0).Substring(2, 2)
         End If
-        If xy(1).Length = 6 Then
-            Stunde = CInt(xy(1).Substring(0, 2))
-            Minute = CInt(xy(1).Substring(2, 2))
-            Sekunde = CInt(xy(1).Substring(4, 2))
+        If Felder(1).Length = 6 Then
+            Stunde = CInt(Felder(1).Substring(0, 2))
+            Minute = CInt(Felder(1).Substring(2, 2))
+            Sekunde = CInt(Felder(1).Substring(4, 2))
         End If
-        If xy(2).Length = 2 Then
-            Millisekunde = CInt(xy(2))
+        If Felder(2).Length = 2 Then
+            Millisekunde = CInt(Felder(2))
         End If
         ' The year comes from the PC clock, as the line carries none. Date and time are joined as
         ' text and converted back with the current culture. If that throws, time1 is Static and
@@ -1124,31 +1124,31 @@ Public Class Hintergrund
         Catch ex As Exception
         End Try
 
-        Datumstreifen = xy(3)
+        Datumstreifen = Felder(3)
         ' An asterisk before a channel field marks that channel active. After it is removed, the
         ' first character is the range digit (0, 1 or 2) and the rest is the hex value.
-        If xy(4).StartsWith("*") Then
+        If Felder(4).StartsWith("*") Then
             ML2KanalAktiv(1) = True
-            xy(4) = xy(4).Replace("*", "")
+            Felder(4) = Felder(4).Replace("*", "")
         End If
-        K1Messbereich = xy(4)
-        If xy(5).StartsWith("*") Then
+        K1Messbereich = Felder(4)
+        If Felder(5).StartsWith("*") Then
             ML2KanalAktiv(2) = True
-            xy(5) = xy(5).Replace("*", "")
+            Felder(5) = Felder(5).Replace("*", "")
         End If
-        K2Messbereich = xy(5)
-        If xy(6).StartsWith("*") Then
+        K2Messbereich = Felder(5)
+        If Felder(6).StartsWith("*") Then
             ML2KanalAktiv(3) = True
-            xy(6) = xy(6).Replace("*", "")
+            Felder(6) = Felder(6).Replace("*", "")
         End If
-        K3Messbereich = xy(6)
-        If xy(7).StartsWith("*") Then
+        K3Messbereich = Felder(6)
+        If Felder(7).StartsWith("*") Then
             ML2KanalAktiv(4) = True
-            xy(7) = xy(7).Replace("*", "")
+            Felder(7) = Felder(7).Replace("*", "")
         End If
-        K4Messbereich = xy(7)
-        'xy(8) enthält die Batteriespannung
-        Batteriespannung = Val("&H" & xy(8))
+        K4Messbereich = Felder(7)
+        'Felder(8) enthält die Batteriespannung
+        Batteriespannung = Val("&H" & Felder(8))
 
         ' All four channel fields are split and computed even when inactive. Each must therefore
         ' hold a range digit plus at least one hex digit.
