@@ -1469,38 +1469,38 @@ Public Class Hintergrund
             zeichenfläche.InterpolationMode = Drawing2D.InterpolationMode.High
             zeichenfläche.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
 
-            Dim laenge As New Rectangle(0, 0, Me.Width, Me.Height) 'hier den Zeichenbereich einstellen
-            zeichenfläche.SetClip(laenge, Drawing2D.CombineMode.Replace)
+            Dim Ausschnitt As New Rectangle(0, 0, Me.Width, Me.Height) 'hier den Zeichenbereich einstellen
+            zeichenfläche.SetClip(Ausschnitt, Drawing2D.CombineMode.Replace)
             Call Hintergrund_zeichnen() '   Hintergrund zeichnen
             ' Holes, grid and scale labels are clipped to x 2 to 666, left of the readout panel.
-            laenge = New Rectangle(2, 2, 665, Me.Height)
-            zeichenfläche.SetClip(laenge, Drawing2D.CombineMode.Replace)
+            Ausschnitt = New Rectangle(2, 2, 665, Me.Height)
+            zeichenfläche.SetClip(Ausschnitt, Drawing2D.CombineMode.Replace)
             Call Löcher_schieben(aufruf_zeichnen)
             Call Waagerechte_init()
             Call BeschriftungSkala1()
             Call BeschriftungSkala2()
             If IsML2 = False Then
-                laenge = New Rectangle(665, 0, 132, 407)
-                zeichenfläche.SetClip(laenge, Drawing2D.CombineMode.Replace)
+                Ausschnitt = New Rectangle(665, 0, 132, 407)
+                zeichenfläche.SetClip(Ausschnitt, Drawing2D.CombineMode.Replace)
                 Call Messwerte_schreiben() '   Gerätetypabhängig
-                laenge = New Rectangle(665, 348, 130, 60)
-                zeichenfläche.SetClip(laenge, Drawing2D.CombineMode.Replace)
+                Ausschnitt = New Rectangle(665, 348, 130, 60)
+                zeichenfläche.SetClip(Ausschnitt, Drawing2D.CombineMode.Replace)
 
                 Call Batterie_zeichnen() '  Immer abhängig vom gewählten Bereich und daher hier.
-                laenge = New Rectangle(2, 13, 663, Me.Height - 33)
-                zeichenfläche.SetClip(laenge)
+                Ausschnitt = New Rectangle(2, 13, 663, Me.Height - 33)
+                zeichenfläche.SetClip(Ausschnitt)
                 Call Linien_zeichnen()
 
             Else
-                laenge = New Rectangle(665, 0, 132, 407)
-                zeichenfläche.SetClip(laenge, Drawing2D.CombineMode.Replace)
+                Ausschnitt = New Rectangle(665, 0, 132, 407)
+                zeichenfläche.SetClip(Ausschnitt, Drawing2D.CombineMode.Replace)
                 Call Messwerte_schreiben_ML2() '   Gerätetypabhängig
-                laenge = New Rectangle(665, 348, 130, 60)
-                zeichenfläche.SetClip(laenge, Drawing2D.CombineMode.Replace)
+                Ausschnitt = New Rectangle(665, 348, 130, 60)
+                zeichenfläche.SetClip(Ausschnitt, Drawing2D.CombineMode.Replace)
 
                 Call Batterie_zeichnen() '  Immer abhängig vom gewählten Bereich und daher hier.
-                laenge = New Rectangle(2, 13, 663, Me.Height - 33)
-                zeichenfläche.SetClip(laenge)
+                Ausschnitt = New Rectangle(2, 13, 663, Me.Height - 33)
+                zeichenfläche.SetClip(Ausschnitt)
                 Call Linien_zeichnen()
 
             End If
@@ -1602,14 +1602,14 @@ Public Class Hintergrund
     Private Sub Löcher_schieben(iLöcher As Integer)
         Dim löcher As Integer
         With zeichenfläche
-            Dim lauf As Rectangle = New Rectangle(position.X1 + 2, position.Y1 + 2, position.Plottbreite - 2, position.Plotthöhe - 4)
-            .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
+            Dim Ausschnitt As Rectangle = New Rectangle(position.X1 + 2, position.Y1 + 2, position.Plottbreite - 2, position.Plotthöhe - 4)
+            .SetClip(New Region(Ausschnitt), Drawing2D.CombineMode.Replace)
             For löcher = 0 To 28
                 zeichenfläche.DrawEllipse(Pens.Gray, wert.Loch(löcher).X - iLöcher * 2, wert.Loch(löcher).Y, 6, 6)
                 Call Langloch(wert.Loch(löcher).X - iLöcher * 2, wert.Loch(löcher).Y + 543, Pens.Gray)
             Next
-            lauf = New Rectangle(0, 0, Me.Width, Me.Height)
-            .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
+            Ausschnitt = New Rectangle(0, 0, Me.Width, Me.Height)
+            .SetClip(New Region(Ausschnitt), Drawing2D.CombineMode.Replace)
         End With
     End Sub
 
@@ -1651,16 +1651,16 @@ Public Class Hintergrund
         LS = New Pen(Color.LightGray, 1)
         SchritteH += 1
         With zeichenfläche
-            Dim lauf As Rectangle = New Rectangle(position.X1 + 2, position.Y1 + 25, position.Plottbreite - 2, position.Plotthöhe - 45)
-            .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
+            Dim Ausschnitt As Rectangle = New Rectangle(position.X1 + 2, position.Y1 + 25, position.Plottbreite - 2, position.Plotthöhe - 45)
+            .SetClip(New Region(Ausschnitt), Drawing2D.CombineMode.Replace)
             For linien = 0 To 6
                 For x = AkXStart + 2 To position.Plottbreite + 12 Step 12
                     .DrawLine(LS, x - (SchritteH - 1) * 2, akYStart + linien * Versch, x - (SchritteH - 1) * 2 + 3, akYStart + linien * Versch)
                 Next
             Next
             If SchritteH = 6 Then SchritteH = 0
-            lauf = New Rectangle(0, 0, Me.Width, Me.Height)
-            .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
+            Ausschnitt = New Rectangle(0, 0, Me.Width, Me.Height)
+            .SetClip(New Region(Ausschnitt), Drawing2D.CombineMode.Replace)
         End With
     End Sub
 
@@ -1945,16 +1945,16 @@ Public Class Hintergrund
             .DrawString(DS.DatumTag, UFont, FührungBrush, position.AnzeigeX1 + 21, position.Y1 + 120 + 137.5 + 25)
             .FillRectangle(BrushK1, position.AnzeigeX1 + 5, position.Y1 + 10 + 80 + 165 + 25 + 36, position.AnzeigeBreite - 5, 28)
 
-            Dim tmp() As String
+            Dim Zeitteile() As String
 
             ' Only the part before the first space of the time is drawn.
             If DS.Uhrzeit.Contains(" ") Then
-                tmp = DS.Uhrzeit.Split(" ")
+                Zeitteile = DS.Uhrzeit.Split(" ")
             Else
-                ReDim tmp(1)
-                tmp(0) = DS.Uhrzeit
+                ReDim Zeitteile(1)
+                Zeitteile(0) = DS.Uhrzeit
             End If
-            .DrawString(tmp(0), UFont, FührungBrush, position.AnzeigeX1 + 21, position.Y1 + 140 + 137.5 + 25 + 15)
+            .DrawString(Zeitteile(0), UFont, FührungBrush, position.AnzeigeX1 + 21, position.Y1 + 140 + 137.5 + 25 + 15)
 
             Dim Rechteck As Rectangle = New Rectangle(666, 540, 130, 20)
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
@@ -2088,44 +2088,44 @@ Public Class Hintergrund
                 End If
             End If
 
-            Dim lauf As Integer 'Ausrichtung nach Einheit verändern
+            Dim WertX As Integer 'Ausrichtung nach Einheit verändern
             If wert.EinheitK1.Contains("m") Then
                 If wert.MesswertK1 >= 0 Then
-                    lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 14
+                    WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 14
                 Else
-                    lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 14
+                    WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 14
                 End If
                 Select Case Sollwert_K1.Length
                     Case 3
-                        lauf = lauf + 2
+                        WertX = WertX + 2
                     Case 4
-                        lauf = lauf + 6
+                        WertX = WertX + 6
                     Case 5
-                        lauf = lauf + 10
+                        WertX = WertX + 10
                     Case 6
-                        lauf = lauf + 14
+                        WertX = WertX + 14
                     Case Else
-                        lauf = lauf - 5
+                        WertX = WertX - 5
                 End Select
             Else
                 If DS.MessbereichK1.Contains("30") Then
                     If wert.MesswertK1 >= 0 Then
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 19
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 19
                     Else
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 1 + 19
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 1 + 19
                     End If
-                    If Sollwert_K1.Length = 5 Then lauf = lauf + 4
+                    If Sollwert_K1.Length = 5 Then WertX = WertX + 4
                 Else
                     If wert.MesswertK1 >= 0 Then
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 23
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 23
                     Else
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 4 + 23
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K1.Length * 23) + 4 + 23
                     End If
                 End If
             End If
 
             If DS.Uhrzeit.Contains("--") Then Sollwert_K1 = "-,---"
-            .DrawString(Sollwert_K1, LCDFont1ML2, FührungBrush, lauf, 101)
+            .DrawString(Sollwert_K1, LCDFont1ML2, FührungBrush, WertX, 101)
             'K2
             .DrawString(ausgabe_kanal & " 2", StatusFont, BrushK2ML2, position.AnzeigeX1 + 5, position.Y1 + 80 + 55 + 25)
             .FillRectangle(BrushK1, position.AnzeigeX1 + 5, position.Y1 + 100 + 55 + 25, position.AnzeigeBreite - 5, 55)
@@ -2155,41 +2155,41 @@ Public Class Hintergrund
             'Ausrichtung nach Einheit verändern
             If wert.EinheitK2.Contains("m") Then
                 If wert.MesswertK2 >= 0 Then
-                    lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 14
+                    WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 14
                 Else
-                    lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 14
+                    WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 14
                 End If
                 Select Case Sollwert_K2.Length
                     Case 3
-                        lauf = lauf + 2
+                        WertX = WertX + 2
                     Case 4
-                        lauf = lauf + 6
+                        WertX = WertX + 6
                     Case 5
-                        lauf = lauf + 10
+                        WertX = WertX + 10
                     Case 6
-                        lauf = lauf + 14
+                        WertX = WertX + 14
                     Case Else
-                        lauf = lauf - 5
+                        WertX = WertX - 5
                 End Select
             Else
                 If DS.MessbereichK2.Contains("30") Then
                     If wert.MesswertK2 >= 0 Then
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 19
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 19
                     Else
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 1 + 19
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 1 + 19
                     End If
-                    If Sollwert_K2.Length = 5 Then lauf = lauf + 4
+                    If Sollwert_K2.Length = 5 Then WertX = WertX + 4
                 Else
                     If wert.MesswertK2 >= 0 Then
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 23
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 23
                     Else
-                        lauf = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 4 + 23
+                        WertX = position.AnzeigeX1 + (position.AnzeigeBreite - Sollwert_K2.Length * 23) + 4 + 23
                     End If
                 End If
             End If
 
             If DS.Uhrzeit.Contains("--") Then Sollwert_K2 = "-,---"
-            .DrawString(Sollwert_K2, LCDFont1ML2, FührungBrush, lauf, 196)
+            .DrawString(Sollwert_K2, LCDFont1ML2, FührungBrush, WertX, 196)
 
             .DrawString(My.Resources.String11, New Drawing.Font("Arial", 16, FontStyle.Bold, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 4, position.Y1 + 10 + 80 + 165 + 25 - 20)
             .FillRectangle(BrushK1, position.AnzeigeX1 + 5, position.Y1 + 10 + 80 + 165 + 25, position.AnzeigeBreite - 5, 28)
@@ -2226,8 +2226,8 @@ Public Class Hintergrund
             .DrawLines(pen1, wert.LinieK1)
             .DrawLines(pen2, wert.LinieK2)
 
-            Dim lauf As Rectangle = New Rectangle(position.X1, position.Y1, Me.Width, Me.Height) 'hier den Zeichenbereich einstellen
-            .SetClip(New Region(lauf), Drawing2D.CombineMode.Replace)
+            Dim Ausschnitt As Rectangle = New Rectangle(position.X1, position.Y1, Me.Width, Me.Height) 'hier den Zeichenbereich einstellen
+            .SetClip(New Region(Ausschnitt), Drawing2D.CombineMode.Replace)
             Call Zeiger_K1_Zeichnen()
             Call Zeiger_K2_Zeichnen()
         End With
@@ -2356,23 +2356,23 @@ Public Class Hintergrund
         zeichenfläche.DrawLine(Pens.Black, Senk_Linien_X(anz_linien - 1), 30, Senk_Linien_X(anz_linien - 1), 30 + 540)
 
         If diff = 100 Or diff = 500 Then
-            Dim sp() As String
+            Dim Zeitteile() As String
             If Senk_Zeit(anz_linien - 1).Contains(" ") Then
-                sp = Senk_Zeit(anz_linien - 1).Split(" ")
+                Zeitteile = Senk_Zeit(anz_linien - 1).Split(" ")
             Else
-                ReDim sp(1)
-                sp(0) = Senk_Zeit(anz_linien - 1)
+                ReDim Zeitteile(1)
+                Zeitteile(0) = Senk_Zeit(anz_linien - 1)
             End If
-            zeichenfläche.DrawString(sp(0), New Drawing.Font("Arial", 10), Brushes.Gray, Senk_Linien_X(anz_linien - 1), 5)
+            zeichenfläche.DrawString(Zeitteile(0), New Drawing.Font("Arial", 10), Brushes.Gray, Senk_Linien_X(anz_linien - 1), 5)
         Else
-            Dim sp() As String
+            Dim Zeitteile() As String
             If Senk_Zeit(anz_linien - 1).Contains(" ") Then
-                sp = Senk_Zeit(anz_linien - 1).Split(" ")
+                Zeitteile = Senk_Zeit(anz_linien - 1).Split(" ")
             Else
-                ReDim sp(1)
-                sp(0) = Senk_Zeit(anz_linien - 1)
+                ReDim Zeitteile(1)
+                Zeitteile(0) = Senk_Zeit(anz_linien - 1)
             End If
-            If anz_linien Mod 4 = 0 Then zeichenfläche.DrawString(sp(0), New Drawing.Font("Arial", 10), FührungBrush, Senk_Linien_X(anz_linien - 1), 5)
+            If anz_linien Mod 4 = 0 Then zeichenfläche.DrawString(Zeitteile(0), New Drawing.Font("Arial", 10), FührungBrush, Senk_Linien_X(anz_linien - 1), 5)
         End If
 
         'Die Linie ganz links wird gelöscht, wenn sie den Rand erreicht hat:
