@@ -228,12 +228,12 @@ Public Class Hintergrund
     Private Sub Sprache_Fahne_wählen()
 
         'Sprache nur bei erster Meßreihe lesen, sonst immer wieder andere Flagge
-        Dim ul As String = ""
+        Dim Kultur As String = ""
 
         If sprache_i = 0 Then
-            ul = Personalisierung.Sprache
-            If ul = "" Then ul = "de-DE"
-            Select Case ul
+            Kultur = Personalisierung.Sprache
+            If Kultur = "" Then Kultur = "de-DE"
+            Select Case Kultur
                 Case "de-DE"
                     sprache_i = 1
                 Case "en-GB"
@@ -244,15 +244,15 @@ Public Class Hintergrund
         Else
             Select Case sprache_i
                 Case 1
-                    ul = "de-DE"
+                    Kultur = "de-DE"
                 Case 2
-                    ul = "en-GB"
+                    Kultur = "en-GB"
                 Case 3
-                    ul = "fr-FR"
+                    Kultur = "fr-FR"
             End Select
         End If
 
-        Select Case ul
+        Select Case Kultur
             Case "de-DE"
                 PictureBox1.Image = My.Resources.GER1
             Case "en-GB"
@@ -261,8 +261,8 @@ Public Class Hintergrund
                 PictureBox1.Image = My.Resources.FRA1
         End Select
 
-        sprache = System.Globalization.CultureInfo.CreateSpecificCulture(ul)
-        Personalisierung.Sprache = ul
+        sprache = System.Globalization.CultureInfo.CreateSpecificCulture(Kultur)
+        Personalisierung.Sprache = Kultur
         My.Resources.Culture = sprache
 
         ToolTip1.SetToolTip(RangeK1, My.Resources.String4)
@@ -346,7 +346,7 @@ Public Class Hintergrund
     ''' mode.
     ''' </summary>
     Private Sub ComChange()
-        Static clickcount As Integer = 0
+        Static Fehlversuche As Integer = 0
 
         If SerialPort1.IsOpen Then
             SerialPort1.ReadExisting()
@@ -389,12 +389,12 @@ Public Class Hintergrund
 
                 TextBox1.Visible = True
                 TextBox2.Visible = True
-                clickcount = 0
+                Fehlversuche = 0
             Catch ex As Exception
-                ' clickcount is Static. The message shows only on the first failure in a row and
+                ' Fehlversuche is Static. The message shows only on the first failure in a row and
                 ' rearms after a successful open.
-                clickcount += 1
-                If clickcount = 1 Then
+                Fehlversuche += 1
+                If Fehlversuche = 1 Then
                     MsgBox(My.Resources.String14 & " " & SerialPort1.PortName & " " & My.Resources.String14a & vbNewLine, MsgBoxStyle.Information, "LogPlot 2.0")
                 End If
                 Me.Show()
