@@ -1676,11 +1676,9 @@ Public Class Hintergrund
         ' 1000 on they are divided by a thousand. einheit is Static, so the unit after a division
         ' depends on the previous frame. Any exception is swallowed, and the rest of the labels
         ' stay undrawn for that frame.
-        Dim zähler As Short
         Static einheit As String = " "
         Dim BeschriftungsBrush1 As New SolidBrush(Color.Blue) ' Brush dunkelblau
         Dim Werte1(4) As Double
-        Dim Versatz_Y As Integer
         Dim Messbereich1 As Integer
         Dim wertfont1 As Drawing.Font
 
@@ -1688,9 +1686,7 @@ Public Class Hintergrund
             Messbereich1 = Math.Abs(CInt(position(position.Y1, Me.Height)))
             ' The font size is divided by DPIFaktor as in Hintergrund_Load; 10 / 1.25 gives 8.
             wertfont1 = New Font("Arial", CInt(10 / DPIFaktor), FontStyle.Bold)
-            Versatz_Y = CInt(position.SchriftY1(Messbereich1)) - 1
 
-            zähler += 1
             For i As Int16 = 0 To 4
                 'Beschriftung wird übernommen und wenn nötig verändert
                 Werte1(i) = BeschriftungK1(i)
@@ -1769,7 +1765,6 @@ Public Class Hintergrund
                 Next i
                 .DrawString(einheit, wertfont1, BeschriftungsBrush1, (position.SchriftK1X1 + 3), 17)
             End With
-            If zähler = 9 Then zähler = 0
         Catch ex As Exception
 
         End Try
@@ -1781,11 +1776,9 @@ Public Class Hintergrund
 
     '   U-Text für ML2
     Private Sub BeschriftungSkala2_1V()
-        Dim zähler As Short
         Static einheit As String = ""
         Dim BeschriftungsBrush2 As New SolidBrush(Color.Red)
         Dim Werte2(4) As Double
-        Dim Versatz_Y As Integer
         Dim Messbereich2 As Integer
         Dim wertfont2 As Drawing.Font
 
@@ -1793,8 +1786,6 @@ Public Class Hintergrund
             Messbereich2 = Math.Abs(CInt(position(position.Y1, Me.Height)))
 
             wertfont2 = New Font("Arial", CInt(10 / DPIFaktor), FontStyle.Bold)
-            Versatz_Y = CInt(position.SchriftY1(Messbereich2)) - 1
-            zähler += 1
             For i As Int16 = 0 To 4
                 'Beschriftung wird übernommen und wenn nötig verändert
                 Werte2(i) = BeschriftungK2(i)
@@ -1864,7 +1855,6 @@ Public Class Hintergrund
                 Next i
                 .DrawString(einheit, wertfont2, BeschriftungsBrush2, position.SchriftK2X1 + 3, 17)
             End With
-            If zähler = 9 Then zähler = 0
         Catch ex As Exception
         End Try
     End Sub
@@ -1879,7 +1869,6 @@ Public Class Hintergrund
         Dim BrushK1ML2 As New SolidBrush(Color.DodgerBlue)
         Dim BrushK2ML2 As New SolidBrush(Color.Red)
         Dim LCDFont1ML2 As Font = New Font("Digital Readout Thick Upright", 40, FontStyle.Bold, GraphicsUnit.Pixel)
-        Dim LCDFont2ML2 As Font = New Font("Arial", 30, FontStyle.Bold, GraphicsUnit.Pixel)
         Dim StatusFont As Font = New Font("Arial", 18, FontStyle.Regular, GraphicsUnit.Pixel)
         Dim MessbereichFont As Font = New Font("Arial", 12, FontStyle.Bold, GraphicsUnit.Pixel)
         Dim MessbereichFont2 As Font = New Font("Arial", 12, FontStyle.Regular, GraphicsUnit.Pixel)
@@ -1965,7 +1954,7 @@ Public Class Hintergrund
             .SetClip(Rechteck, Drawing2D.CombineMode.Replace)
         End With
         ' Made anew for every frame, so released with it.
-        For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, LCDFont2ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont, sf}
+        For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont, sf}
             Mittel.Dispose()
         Next
     End Sub
@@ -2054,7 +2043,6 @@ Public Class Hintergrund
         Dim BrushK1ML2 As New SolidBrush(Color.DodgerBlue)
         Dim BrushK2ML2 As New SolidBrush(Color.Red)
         Dim LCDFont1ML2 As Font = New Font("Digital Readout Thick Upright", 40, FontStyle.Bold, GraphicsUnit.Pixel)
-        Dim LCDFont2ML2 As Font = New Font("Arial", 30, FontStyle.Bold, GraphicsUnit.Pixel)
         Dim StatusFont As Font = New Font("Arial", 18, FontStyle.Regular, GraphicsUnit.Pixel)
         Dim MessbereichFont As Font = New Font("Arial", 12, FontStyle.Bold, GraphicsUnit.Pixel)
         Dim MessbereichFont2 As Font = New Font("Arial", 12, FontStyle.Regular, GraphicsUnit.Pixel)
@@ -2204,7 +2192,7 @@ Public Class Hintergrund
             .DrawString(" Build " & Build, New Drawing.Font("Arial", 9, FontStyle.Regular, GraphicsUnit.Pixel), ScalaBrush, position.AnzeigeX1 + 80, 546)
         End With
         ' Made anew for every frame, so released with it.
-        For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, LCDFont2ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont}
+        For Each Mittel As IDisposable In New IDisposable() {BrushK1, BrushK1ML2, BrushK2ML2, LCDFont1ML2, StatusFont, MessbereichFont, MessbereichFont2, UFont}
             Mittel.Dispose()
         Next
     End Sub
