@@ -634,7 +634,7 @@ Public Class Hintergrund
         BeschriftungK1(3) = (-0.5 + (Versatz / 2)) * faktork1
         BeschriftungK1(4) = (-1 + (Versatz / 2)) * faktork1
 
-        position.Versatz_Skala1 = Convert.ToInt32(Math.Round(CInt(Versatz * 1.5 * position(position.Y1, position.Plotthöhe)), 0, MidpointRounding.AwayFromZero))
+        position.Versatz_Skala1 = CInt(Versatz * 1.5 * position(position.Y1, position.Plotthöhe))
     End Sub
 
     Private Sub VerschiebungK2_ValueChanged(sender As System.Object, e As System.EventArgs) Handles VerschiebungK2.ValueChanged
@@ -645,7 +645,7 @@ Public Class Hintergrund
         BeschriftungK2(2) = (0 + (Versatz / 2)) * faktork2
         BeschriftungK2(3) = (-0.5 + (Versatz / 2)) * faktork2
         BeschriftungK2(4) = (-1 + (Versatz / 2)) * faktork2
-        position.Versatz_Skala2 = Convert.ToInt32(Math.Round(CInt(Versatz * 1.5 * position(position.Y1, position.Plotthöhe)), 0, MidpointRounding.AwayFromZero))
+        position.Versatz_Skala2 = CInt(Versatz * 1.5 * position(position.Y1, position.Plotthöhe))
     End Sub
 
     ''' <summary>
